@@ -121,7 +121,7 @@ namespace DaldeVio.RalvoBex
                 {
                     case Launchpad.S:
                         {
-                            return LPS_MC_GetKey(noteNumber);
+                            return LPS_MC_GetKey(noteNumber, commandCode);
                         }
                     case Launchpad.MK2:
                         {
@@ -160,9 +160,9 @@ namespace DaldeVio.RalvoBex
                 return -1;
             }
 
-            private static int LPS_MC_GetKey(int pitch)
+            private static int LPS_MC_GetKey(int pitch, NewHandler.CommandCode commandCode)
             {
-                if (pitch >= 104 && pitch <= 111)
+                if (commandCode == NewHandler.CommandCode.ControlChange && pitch >= 104 && pitch <= 111)
                     return pitch - 103;
                 switch (pitch)
                 {
