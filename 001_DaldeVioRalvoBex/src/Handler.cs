@@ -107,10 +107,13 @@ namespace DaldeVio.RalvoBex
                 if (NowMode == keyLEDAssistantWorkMode.FullPadMode)
                 {
                     // FPMの時
+                    FullPad_Assistant(midiSig, midiCmd);
                 }
                 else if (NowMode == keyLEDAssistantWorkMode.FunctionButtonMode1)
                 {
                 }
+                else if (NowMode == keyLEDAssistantWorkMode.FunctionButtonMode2)
+                    FunctionButtonMode2_Assistant(midiSig, midiCmd);
             }
 
             /// <summary>
