@@ -285,6 +285,7 @@ namespace DaldeVio.RalvoBex.keyLEDAssistant.FrameFocused
             if (!isFeedBack)
             {
                 xmlWriter.WriteStartElement("clickedbutton");
+                xmlWriter.WriteAttributeString("x", isMCBtn ? "mc" : "0");
                 xmlWriter.WriteEndElement();
             }
 
@@ -293,6 +294,7 @@ namespace DaldeVio.RalvoBex.keyLEDAssistant.FrameFocused
             {
                 xmlWriter.WriteStartElement("scripts");
                 xmlWriter.WriteAttributeString("delay", Conversions.ToString(scriptDelay));
+                xmlWriter.WriteAttributeString("loopnumber", Conversions.ToString(scriptLoopNum));
                 foreach (var frame in ScriptFrames)
                 {
                     xmlWriter.WriteStartElement("frame");
@@ -330,6 +332,7 @@ namespace DaldeVio.RalvoBex.keyLEDAssistant.FrameFocused
                     xmlWriter.WriteStartElement("scripts");
                     xmlWriter.WriteAttributeString("chain", Conversions.ToString(feedback.Key));
                     xmlWriter.WriteAttributeString("delay", Conversions.ToString(FeedbackDelays[feedback.Key]));
+                    xmlWriter.WriteAttributeString("loopnumber", Conversions.ToString(FeedbackLoopNums[feedback.Key]));
                     foreach (var frame in feedback.Value)
                     {
                         xmlWriter.WriteStartElement("frame");
