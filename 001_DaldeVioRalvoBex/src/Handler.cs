@@ -127,11 +127,11 @@ namespace DaldeVio.RalvoBex
             {
                 // Midi Launchpadに送信
                 if (Launchpad == LaunchpadType.LaunchpadS)
-                    outputDevice.SendBuffer(new byte[] { 144, checked((byte)(((x - 1) * 16) + (y - 1))), 0 });
+                    outputDevice.SendBuffer(new byte[] { 144, checked((byte)(((x - 1) * 16) + (y - 1))), checked((byte)velo) });
                 else if (Launchpad == LaunchpadType.LaunchpadMK2)
-                    outputDevice.SendBuffer(new byte[] { 144, checked((byte)(10 * (9 - x) + y)), 0 });
+                    outputDevice.SendBuffer(new byte[] { 144, checked((byte)(10 * (9 - x) + y)), checked((byte)velo) });
                 else if (Launchpad == LaunchpadType.LaunchpadPro)
-                    outputDevice.SendBuffer(new byte[] { 144, checked((byte)(10 * (9 - x) + y)), 0 });
+                    outputDevice.SendBuffer(new byte[] { 144, checked((byte)(10 * (9 - x) + y)), checked((byte)velo) });
                 else if (Launchpad == LaunchpadType.MidiFighter)
                     if (1 <= y & y <= 4)
                         outputDevice.SendBuffer(checked(new byte[] { 144, (byte)(-4 * x + y + 67), (byte)velo }));
@@ -200,7 +200,7 @@ namespace DaldeVio.RalvoBex
             /// <seealso cref="AddFrame(AssistantButtonValue[,])">AddFrame(PadData)</seealso>
             public void AddFrame()
             {
-                keyLEDFrames.Add(NowbuttonColors);
+                keyLEDFrames.Add((AssistantButtonValue[,])NowbuttonColors.Clone());
             }
 
             /// <summary>

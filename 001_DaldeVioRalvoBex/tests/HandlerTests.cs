@@ -49,6 +49,7 @@ namespace DaldeVio.RalvoBex.keyLEDAssistant.Tests
                     }
 
                 Assert.Equal(sent, log.Lines().Select(line => handler.RecvMidiSig(Convert.ToInt32(line.Split(' ')[1], 16))));
+                Assert.All(log.Lines(), line => Assert.EndsWith(" 05", line));
             }
         }
 
@@ -60,13 +61,16 @@ namespace DaldeVio.RalvoBex.keyLEDAssistant.Tests
             var handler = new Handler(ref buttons, ref device, Handler.LaunchpadType.LaunchpadPro);
             var first = new Handler.AssistantButtonValue[9, 9];
             var second = new Handler.AssistantButtonValue[9, 9];
+            first[1, 2] = new Handler.AssistantButtonValue(true, Color.Lime, 21);
             handler.AddFrame(first);
             handler.NowbuttonColors = second;
             handler.AddFrame();
+            second[1, 2] = first[1, 2];
 
-            Assert.Same(second, handler.ReadFrame(1));
+            Assert.Same(first, handler.ReadFrame(0));
+            Assert.Null(handler.ReadFrame(1)[1, 2]);
             handler.RemoveFrame(0);
-            Assert.Same(second, handler.ReadFrame(0));
+            Assert.Null(handler.ReadFrame(0)[1, 2]);
             Assert.Single(handler.keyLEDFrames);
         }
     }
