@@ -150,35 +150,32 @@ namespace DaldeVio.RalvoBex
                 int resultY = default;
                 if (Launchpad == LaunchpadType.LaunchpadS)
                 {
-                    resultX = (int)Math.Round(Math.Truncate((double)(pitch / 16)) + 1d);
+                    resultX = pitch / 16 + 1;
                     resultY = pitch % 16 + 1;
                 }
                 else if (Launchpad == LaunchpadType.LaunchpadMK2)
                 {
-                    resultX = (int)Math.Round(9d - Math.Truncate((double)(pitch / 10)));
+                    resultX = 9 - pitch / 10;
                     resultY = pitch % 10;
                 }
                 else if (Launchpad == LaunchpadType.LaunchpadPro)
                 {
-                    resultX = (int)Math.Round(9d - Math.Truncate((double)(pitch / 10)));
+                    resultX = 9 - pitch / 10;
                     resultY = pitch % 10;
                 }
                 else if (Launchpad == LaunchpadType.MidiFighter)
                     if (pitch >= 36 & pitch <= 67)
                     {
-                        resultX = (int)Math.Round(Math.Truncate((double)(67 - pitch) / 4d) + 1d);
+                        resultX = (67 - pitch) / 4 + 1;
                         resultY = 4 - ((67 - pitch) % 4);
                     }
                     else if (pitch >= 68 & pitch <= 99)
                     {
-                        resultX = (int)Math.Round(Math.Truncate((double)(99 - pitch) / 4d) + 1d);
+                        resultX = (99 - pitch) / 4 + 1;
                         resultY = 8 - ((99 - pitch) % 4);
                     }
 
-                // Return用のポイント
-                Point returnresult;
-                returnresult = new Point(resultX, resultY);
-                return returnresult;
+                return new Point(resultX, resultY);
             }
 
             /// <summary>

@@ -28,20 +28,19 @@ namespace DaldeVio.RalvoBex
 
             public static Point GetKey(Launchpad launchpadType, int noteNumber, bool isCM)
             {
-                Point returnres;
                 int X = 0;
                 int Y = 0;
                 switch (launchpadType)
                 {
                     case Launchpad.S:
                         {
-                            X = Convert.ToInt32(Math.Truncate(noteNumber / 16d)) + 1;
+                            X = noteNumber / 16 + 1;
                             Y = noteNumber % 16 + 1;
                             break;
                         }
                     case Launchpad.MK2:
                         {
-                            X = 9 - Convert.ToInt32(Math.Truncate(noteNumber / 10d));
+                            X = 9 - noteNumber / 10;
                             Y = noteNumber % 10;
                             break;
                         }
@@ -50,7 +49,7 @@ namespace DaldeVio.RalvoBex
                         {
                             if (!isCM)
                             {
-                                X = 9 - Convert.ToInt32(Math.Truncate(noteNumber / 10d));
+                                X = 9 - noteNumber / 10;
                                 Y = noteNumber % 10;
                             }
                             else
@@ -77,8 +76,7 @@ namespace DaldeVio.RalvoBex
                     Y = MC_GetKey(launchpadType, noteNumber, NewHandler.CommandCode.NoteOn, isCM);
                 }
 
-                returnres = new Point(X, Y);
-                return returnres;
+                return new Point(X, Y);
             }
 
             public static bool IsPadFromPoint(int x, int y)
@@ -93,8 +91,7 @@ namespace DaldeVio.RalvoBex
 
             private static Point GetKey_DrumRackLayout(int noteNumber)
             {
-                Point returnres;
-                returnres = default;
+                Point returnres = default;
                 if (noteNumber >= 36 && noteNumber <= 67)
                 {
                     returnres.X = Convert.ToInt32(Math.Ceiling((68 - noteNumber) / 4d));
@@ -197,7 +194,7 @@ namespace DaldeVio.RalvoBex
                     case 29:
                     case 19:
                         {
-                            return 17 - Convert.ToInt32(Math.Truncate(pitch / 10d));
+                            return 17 - pitch / 10;
                         }
                 }
 
@@ -219,7 +216,7 @@ namespace DaldeVio.RalvoBex
                     case 29:
                     case 19:
                         {
-                            return 17 - Convert.ToInt32(Math.Truncate(pitch / 10d));
+                            return 17 - pitch / 10;
                         }
 
                     default:
@@ -241,7 +238,7 @@ namespace DaldeVio.RalvoBex
                                     case 70:
                                     case 80:
                                         {
-                                            return (int)Math.Round(24d + pitch / 10d);
+                                            return 24 + pitch / 10;
                                         }
                                 }
                             }
