@@ -227,12 +227,12 @@ namespace DaldeVio.RalvoBex
             {
                 if (midiCmd == MidiCommandCode.ControlChange)
                 {
-                    ControlChangeEvent result = (ControlChangeEvent)midiSig;
-                    Point temp = RecvMidiSig((int)result.Controller);
-                    if (result.ControllerValue > 0)
+                    ControlChangeEvent controlChange = (ControlChangeEvent)midiSig;
+                    Point button = RecvMidiSig((int)controlChange.Controller);
+                    if (controlChange.ControllerValue > 0)
                     {
-                        buttonDic[Conversions.ToString(temp.X) + Conversions.ToString(temp.Y)].BackColor = NowColor.rgbColor;
-                        NowbuttonColors[temp.X, temp.Y] = new AssistantButtonValue(NowColor.isVelocity, NowColor.rgbColor, NowColor.Velocity);
+                        buttonDic[Conversions.ToString(button.X) + Conversions.ToString(button.Y)].BackColor = NowColor.rgbColor;
+                        NowbuttonColors[button.X, button.Y] = new AssistantButtonValue(NowColor.isVelocity, NowColor.rgbColor, NowColor.Velocity);
                     }
                 }
             }
@@ -244,12 +244,12 @@ namespace DaldeVio.RalvoBex
             {
                 if (midiCmd == MidiCommandCode.ControlChange)
                 {
-                    ControlChangeEvent result = (ControlChangeEvent)midiSig;
-                    Point temp = RecvMidiSig((int)result.Controller);
-                    if (result.ControllerValue > 0)
+                    ControlChangeEvent controlChange = (ControlChangeEvent)midiSig;
+                    Point button = RecvMidiSig((int)controlChange.Controller);
+                    if (controlChange.ControllerValue > 0)
                     {
-                        buttonDic[Conversions.ToString(temp.X) + Conversions.ToString(temp.Y)].BackColor = NowColor.rgbColor;
-                        NowbuttonColors[temp.X, temp.Y] = new AssistantButtonValue(NowColor.isVelocity, NowColor.rgbColor, NowColor.Velocity);
+                        buttonDic[Conversions.ToString(button.X) + Conversions.ToString(button.Y)].BackColor = NowColor.rgbColor;
+                        NowbuttonColors[button.X, button.Y] = new AssistantButtonValue(NowColor.isVelocity, NowColor.rgbColor, NowColor.Velocity);
                     }
                 }
             }

@@ -108,41 +108,41 @@ namespace DaldeVio.RalvoBex
 
 
 
-            public void DoAssist(NAudio.Midi.MidiEvent x)
+            public void DoAssist(NAudio.Midi.MidiEvent midiEvent)
             {
-                if (x.CommandCode == NAudio.Midi.MidiCommandCode.NoteOn)
+                if (midiEvent.CommandCode == NAudio.Midi.MidiCommandCode.NoteOn)
                 {
-                    NAudio.Midi.NoteEvent temp = (NAudio.Midi.NoteEvent)x;
-                    if (temp.Velocity == 0 | _selectedVelocity == -1)
+                    NAudio.Midi.NoteEvent note = (NAudio.Midi.NoteEvent)midiEvent;
+                    if (note.Velocity == 0 | _selectedVelocity == -1)
                         return;
-                    if (keyLEDAssist_LEDConverter.MC_GetKey(temp.NoteNumber, Launchpad, CommandCode.NoteOn, IsCustomMode) == -1)
+                    if (keyLEDAssist_LEDConverter.MC_GetKey(note.NoteNumber, Launchpad, CommandCode.NoteOn, IsCustomMode) == -1)
                     {
-                        Point LP = LaunchpadFunctions.GetKey((LaunchpadFunctions.Launchpad)Launchpad, temp.NoteNumber, IsCustomMode);
+                        Point pad = LaunchpadFunctions.GetKey((LaunchpadFunctions.Launchpad)Launchpad, note.NoteNumber, IsCustomMode);
                         if (_selectedVelocity >= 0 & _selectedVelocity <= 127)
                         {
-                            LED_ON(LP.X, LP.Y, _selectedVelocity);
-                            lededit_ctrl["lededit_" + Conversions.ToString(LP.X) + Conversions.ToString(LP.Y)].BackColor =
-                                ColorTranslator.FromHtml(Conversions.ToString("#" + ColorLibrary.Velo2HTML(Conversions.ToString(_selectedVelocity))));
-                            lededit_ctrl["lededit_" + Conversions.ToString(LP.X) + Conversions.ToString(LP.Y)].Tag = "v;" + Conversions.ToString(_selectedVelocity);
+                            LED_ON(pad.X, pad.Y, _selectedVelocity);
+                            lededit_ctrl["lededit_" + Conversions.ToString(pad.X) + Conversions.ToString(pad.Y)].BackColor =
+                                ColorTranslator.FromHtml("#" + ColorLibrary.Velo2HTML(Conversions.ToString(_selectedVelocity)));
+                            lededit_ctrl["lededit_" + Conversions.ToString(pad.X) + Conversions.ToString(pad.Y)].Tag = "v;" + Conversions.ToString(_selectedVelocity);
                         }
                     }
                     else
                     {
-                        int Requested_Y = keyLEDAssist_LEDConverter.MC_GetKey(temp.NoteNumber, Launchpad, CommandCode.NoteOn, IsCustomMode);
+                        int Requested_Y = keyLEDAssist_LEDConverter.MC_GetKey(note.NoteNumber, Launchpad, CommandCode.NoteOn, IsCustomMode);
                         if (_selectedVelocity >= 0 & _selectedVelocity <= 127)
                         {
                             LED_ON(-1, Requested_Y, _selectedVelocity);
                             lededit_ctrl["lededit_mc" + Conversions.ToString(Requested_Y)].BackColor =
-                                ColorTranslator.FromHtml(Conversions.ToString("#" + ColorLibrary.Velo2HTML(Conversions.ToString(_selectedVelocity))));
+                                ColorTranslator.FromHtml("#" + ColorLibrary.Velo2HTML(Conversions.ToString(_selectedVelocity)));
                             lededit_ctrl["lededit_mc" + Conversions.ToString(Requested_Y)].Tag = "v;" + Conversions.ToString(_selectedVelocity);
                         }
                     }
                 }
-                else if (x.CommandCode == NAudio.Midi.MidiCommandCode.ControlChange)
+                else if (midiEvent.CommandCode == NAudio.Midi.MidiCommandCode.ControlChange)
                 {
-                    NAudio.Midi.ControlChangeEvent temp = (NAudio.Midi.ControlChangeEvent)x;
-                    int pitch = (int)temp.Controller;
-                    int velo = temp.ControllerValue;
+                    NAudio.Midi.ControlChangeEvent controlChange = (NAudio.Midi.ControlChangeEvent)midiEvent;
+                    int pitch = (int)controlChange.Controller;
+                    int velo = controlChange.ControllerValue;
                     if (velo > 0)
                     {
                         pitch = keyLEDAssist_LEDConverter.MC_GetKey(pitch, Launchpad, CommandCode.ControlChange, IsCustomMode);
@@ -150,7 +150,7 @@ namespace DaldeVio.RalvoBex
                         {
                             LED_ON(-1, pitch, _selectedVelocity);
                             lededit_ctrl["lededit_mc" + Conversions.ToString(pitch)].BackColor =
-                                ColorTranslator.FromHtml(Conversions.ToString("#" + ColorLibrary.Velo2HTML(Conversions.ToString(_selectedVelocity))));
+                                ColorTranslator.FromHtml("#" + ColorLibrary.Velo2HTML(Conversions.ToString(_selectedVelocity)));
                             lededit_ctrl["lededit_mc" + Conversions.ToString(pitch)].Tag = "v;" + Conversions.ToString(_selectedVelocity);
                         }
                     }
