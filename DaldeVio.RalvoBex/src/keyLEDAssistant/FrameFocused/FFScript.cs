@@ -140,14 +140,13 @@ namespace DaldeVio.RalvoBex.keyLEDAssistant.FrameFocused
         {
             var scriptFfscript = XDocument.Load(Path).Element("ffscript");
             var versionStr = scriptFfscript.Element("assistantlibversion").Value;
-            Version tmp = new Version();
-            if (Version.TryParse(versionStr, out tmp) == false)
+            if (Version.TryParse(versionStr, out Version parsedVersion) == false)
             {
                 keyLEDAssistantLibVersion = new Version("0.0.0.0");
             }
             else
             {
-                keyLEDAssistantLibVersion = tmp;
+                keyLEDAssistantLibVersion = parsedVersion;
             }
             if (scriptFfscript.Element("scriptname").Value != "FeedBack")
             {
@@ -165,13 +164,12 @@ namespace DaldeVio.RalvoBex.keyLEDAssistant.FrameFocused
                     var clickedbutton = scriptFfscript.Element("clickedbutton");
                     isMCBtn = clickedbutton.Attribute("x").Value == "mc";
                     if (isMCBtn)
-                        clickedbutton.Attribute("x").Value = Conversions.ToString(0);
+                        clickedbutton.Attribute("x").Value = "0";
                     scriptDelay = Conversions.ToInteger(scriptFfscript.Element("scriptblock").Element("scripts").Attribute("delay").Value);
                     scriptLoopNum = Conversions.ToInteger(scriptFfscript.Element("scriptblock").Element("scripts").Attribute("loopnumber").Value);
-                    var bloks = Convert2Frames(scriptFfscript.Element("scriptblock").Element("scripts").Elements("frame"));
-                    ScriptFrames = bloks;
+                    ScriptFrames = Convert2Frames(scriptFfscript.Element("scriptblock").Element("scripts").Elements("frame"));
                 }
-                catch (InvalidCastException ex)
+                catch (InvalidCastException)
                 {
                     throw new InvalidCastException(string.Format("An error occured while setting variable from script data in {0}. (Casting process failed)", Path));
                 }
@@ -196,7 +194,7 @@ namespace DaldeVio.RalvoBex.keyLEDAssistant.FrameFocused
                         FeedbackDelays.Add(chain, Conversions.ToInteger(script.Attribute("delay").Value));
                         FeedbackScripts.Add(chain, blocks);
                     }
-                    catch (InvalidCastException ex)
+                    catch (InvalidCastException)
                     {
                         throw new InvalidCastException(string.Format("An error occured while setting variable from script data in {0}. (Casting process failed)", Path));
                     }
