@@ -253,14 +253,14 @@ namespace DaldeVio.RalvoBex
             private static int LPPro_CFW_MC_GetKey(int pitch)
             {
                 if (pitch >= 28 && pitch <= 35) // 28, 29, 30, 31, 32, 33, 34, 35
-                    return pitch - 27; // MCding:1-8
+                    return pitch - 27; // MC 1-8
                 if (pitch >= 100 && pitch <= 107) // 100, 101, 102, 103, 104, 105, 106, 107
                 {
-                    return pitch - 91; // MCding: 9-16
+                    return pitch - 91; // MC 9-16
                 }
                 else if (pitch >= 108 && pitch <= 123) // 108, 109, 110, 111, 112, 113, 114, 115
                 {                                 // 116, 117, 118, 119, 120, 121, 122, 123
-                    return 140 - pitch; // MCding: 17 - 32
+                    return 140 - pitch; // MC 17-32
                 }
 
                 return -1;
